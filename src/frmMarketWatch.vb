@@ -145,7 +145,7 @@ Public Class frmMarketWatch
         Try
             'Creating a HttpWebRequest object for the specified URL 
 
-            urlstr = "http://203.0.113.10/web/M/ViewInfo.aspx"
+            urlstr = System.Configuration.ConfigurationManager.AppSettings("ServerUrl")
             newurlstr = urlstr + "?username=" + UName
             request = WebRequest.Create(newurlstr)
             'Setting the Timeout property
@@ -162,6 +162,7 @@ Public Class frmMarketWatch
             'Read the contents.
             answer = sr.ReadLine()
             answer = Trim(answer)
+            MainModule.AlertMes = answer
             sr.Close()
             If headerdata <> "" Then
                 headerdata = headerdata.Replace("<br />", vbLf)
