@@ -32,7 +32,7 @@ Public Class MarketWatchTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Global.Client_Application.My.MyProject.Forms.MDIMain = Nothing
+        Global.Client_Application.My.MyProject.Forms.MDIMain = Nothing ' disposes the window and its market watch
         server.Close()
         Directory.Delete(folder, True)
     End Sub
@@ -53,9 +53,16 @@ Public Class MarketWatchTests
         context.Response.Close()
     End Sub
 
+    ' The program's own MDIMain, the default instance that Sub Main runs and the market watch writes to.
+    Private ReadOnly Property MainWindow As MDIMain
+        Get
+            Return Global.Client_Application.My.MyProject.Forms.MDIMain
+        End Get
+    End Property
+
     ' Shows the main window; its Load opens the market watch, whose Load reads the first answer.
     Private Function Start() As frmMarketWatch
-        Global.Client_Application.My.MyProject.Forms.MDIMain.Show()
+        MainWindow.Show()
         Return MainModule.MarketWatch
     End Function
 
@@ -87,9 +94,9 @@ Public Class MarketWatchTests
     <Fact>
     Public Sub StartShowsMarketWatchInsideMainWindow()
         Dim watch As frmMarketWatch = Start()
-        Assert.Same(Global.Client_Application.My.MyProject.Forms.MDIMain, watch.MdiParent)
+        Assert.Same(MainWindow, watch.MdiParent)
         Assert.True(watch.Visible)
-        Assert.True(Global.Client_Application.My.MyProject.Forms.MDIMain.SettingsMenu.Enabled)
+        Assert.True(MainWindow.SettingsMenu.Enabled)
     End Sub
 
     <Fact>
@@ -143,9 +150,9 @@ Public Class MarketWatchTests
     <Fact>
     Public Sub CostSettingsComputeFromLtpIntoStatusBars()
         File.WriteAllText(Path.Combine(folder, "CostSettings.txt"), "GOLD,Gold 10g: ,GOLD*10" & vbCrLf & "NONE,Spare: ,NONE+1" & vbCrLf & "SILVER,Silver kg: ,SILVER*1000-200" & vbCrLf)
-        Dim watch As frmMarketWatch = Start()
+        Start()
         data = Header & "GOLD,101.5,2,102,2,102.5,0,<br />SILVER,24.1,2,24.3,2,24.2,2,<br />"
-        Dim main As MDIMain = Global.Client_Application.My.MyProject.Forms.MDIMain
+        Dim main As MDIMain = MainWindow
         Assert.True(Pump(Function() main.StatusStrip.Items(1).Text = "Gold 10g: 1025"))
         Assert.Equal("Spare: 0", main.StatusStrip.Items(2).Text)
         Assert.Equal("Silver kg: 24000", main.StatusStrip1.Items(0).Text)
@@ -165,7 +172,7 @@ Public Class MarketWatchTests
 
     <Fact>
     Public Sub AlertFromServerShowsOnce()
-        Dim watch As frmMarketWatch = Start()
+        Start()
         body = "Market closes early today" & vbCrLf
         Pump(Function() False, 3)
         Assert.Equal({"Alert: Market closes early today"}, boxes)
