@@ -120,6 +120,7 @@ Public Class frmMarketWatch
                 i += 1
 
             Loop
+            sr.Close()
         End If
     End Sub
     Public Function FindTime(ByVal line0 As String) As String
@@ -198,7 +199,6 @@ Public Class frmMarketWatch
                             k = k + 1
 
                         Next
-                        first = False
                        
                         MainModule.TotItem = 0
                         If MainModule.RowStr <> Nothing Then
@@ -239,7 +239,8 @@ Public Class frmMarketWatch
 
                         l = UBound(MainModule.RWS)
                        
-                        For i = 0 To l - 1
+                        For i = 0 To l
+                            If rs(i) Is Nothing Then Continue For
                             a = rs(i).Split(",")
                             k = 0
                             For j = 0 To UBound(a) - 1
@@ -300,12 +301,14 @@ Public Class frmMarketWatch
 
 
                         Next
+                        first = False
 
                     Else
                         match = False
 
                         For i = 2 To UBound(lines) - 1
                             a = lines(i).Split(",")
+                            If Not MainModule.ScrptRowIndex.ContainsKey(a(0)) Then Continue For
                             k = 0
                             Try
 
@@ -424,6 +427,7 @@ Public Class frmMarketWatch
 
                     If exl = True Then
 
+                        rows = dgvmarket.Rows.Count
                         For i = 0 To rows - 2
 
                             For j = 0 To cols
@@ -480,9 +484,9 @@ Public Class frmMarketWatch
 
       
         If ipchange And cnt >= 5 Then
+            Timer1.Enabled = False
             MsgBox("Your IP Address Changed. Please Logout and Login again.", , "IP Address Change")
             
-            Timer1.Enabled = False
 
         End If
 
@@ -498,6 +502,9 @@ Public Class frmMarketWatch
                 ddeClient_dgv.StartAdvise("R2C1", 1, True, 60000)
 
             Catch ex As Exception
+                exl = False
+                mnuexcel.Checked = False
+                If ddeClient_dgv IsNot Nothing Then ddeClient_dgv.Dispose()
                 MsgBox("Excel not Opened.", , "Open Excel")
             End Try
         End If

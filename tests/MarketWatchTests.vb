@@ -118,6 +118,14 @@ Public Class MarketWatchTests
     End Sub
 
     <Fact>
+    Public Sub FirstLoadIsBuiltAgainAfterAMalformedAnswer()
+        data = Header & "GOLD,101.5,2,102,2,101.75,2,<br />SILVER,24.1,x,24.3,2,24.2,2,<br />"
+        Dim watch As frmMarketWatch = Start()
+        data = Header & "GOLD,101.5,2,102,2,101.75,2,<br />SILVER,24.1,2,24.3,2,24.2,2,<br />"
+        Assert.True(Pump(Function() watch.dgvmarket.Rows.Count > 2 AndAlso Cells(watch, 1) = "SILVER,24.1,24.3,24.2"))
+    End Sub
+
+    <Fact>
     Public Sub UpdateSetsValuesAndColoursByStatus()
         Dim watch As frmMarketWatch = Start()
         data = Header & "SILVER,24,1,24.3,2,24.2,2,<br />GOLD,102,0,102,2,101.75,2,<br />UNKNOWN,1,0,1,0,1,0,<br />"
@@ -130,9 +138,12 @@ Public Class MarketWatchTests
         Assert.Equal({MainModule.LowColor, MainModule.ForeLow}, {silver.Cells(1).Style.BackColor, silver.Cells(1).Style.ForeColor})
     End Sub
 
-    <Fact>
-    Public Sub RowSettingsChooseRowsAndOrder()
-        File.WriteAllText(Path.Combine(folder, "RowSettings.txt"), "SILVER" & vbCrLf & "GOLD" & vbCrLf)
+    ' The last line may lack its line end, and an item that the server doesn't send is left out.
+    <Theory>
+    <InlineData("SILVER" & vbCrLf & "GOLD" & vbCrLf)>
+    <InlineData("SILVER" & vbCrLf & "NICKEL" & vbCrLf & "GOLD")>
+    Public Sub RowSettingsChooseRowsAndOrder(ByVal rowSettings As String)
+        File.WriteAllText(Path.Combine(folder, "RowSettings.txt"), rowSettings)
         data = Header & "GOLD,101.5,2,102,2,101.75,2,<br />COPPER,8.45,2,8.5,2,8.48,2,<br />SILVER,24.1,2,24.3,2,24.2,2,<br />"
         Dim watch As frmMarketWatch = Start()
         Assert.Equal("SILVER,24.1,24.3,24.2", Cells(watch, 0))
@@ -149,12 +160,13 @@ Public Class MarketWatchTests
 
     <Fact>
     Public Sub CostSettingsComputeFromLtpIntoStatusBars()
-        File.WriteAllText(Path.Combine(folder, "CostSettings.txt"), "GOLD,Gold 10g: ,GOLD*10" & vbCrLf & "NONE,Spare: ,NONE+1" & vbCrLf & "SILVER,Silver kg: ,SILVER*1000-200" & vbCrLf)
+        File.WriteAllText(Path.Combine(folder, "RowSettings.txt"), "GOLD" & vbCrLf & "SILVER" & vbCrLf)
+        File.WriteAllText(Path.Combine(folder, "CostSettings.txt"), "GOLD,Gold 10g: ,GOLD*10" & vbCrLf & "COPPER,Hidden: ,COPPER+1" & vbCrLf & "SILVER,Silver kg: ,SILVER*1000-200" & vbCrLf)
         Start()
-        data = Header & "GOLD,101.5,2,102,2,102.5,0,<br />SILVER,24.1,2,24.3,2,24.2,2,<br />"
+        data = Header & "COPPER,8.45,2,8.5,2,8.48,2,<br />GOLD,101.5,2,102,2,102.5,0,<br />SILVER,24.1,2,24.3,2,24.2,2,<br />"
         Dim main As MDIMain = MainWindow
         Assert.True(Pump(Function() main.StatusStrip.Items(1).Text = "Gold 10g: 1025"))
-        Assert.Equal("Spare: 0", main.StatusStrip.Items(2).Text)
+        Assert.Equal("Hidden: 0", main.StatusStrip.Items(2).Text)
         Assert.Equal("Silver kg: 24000", main.StatusStrip1.Items(0).Text)
         Assert.Equal("", main.StatusStrip1.Items(1).Text)
     End Sub

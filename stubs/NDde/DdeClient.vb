@@ -1,7 +1,7 @@
 ' Stand-in for NDde.Client.DdeClient, the client side of a Windows DDE conversation (here: the market
 ' watch exporting its grid to an Excel sheet). Windows DDE and Excel do not exist on this machine, so
-' this keeps only the conversation's state: Connect opens it, and StartAdvise and Poke refuse, as NDde
-' does, with "The client is not connected." until then. Nothing is sent anywhere.
+' this keeps only the conversation's state: Connect opens it, Dispose ends it, and StartAdvise and Poke
+' refuse, as NDde does, with "The client is not connected." while it is not open. Nothing is sent anywhere.
 Imports System.ComponentModel
 
 Public Class DdeClient
@@ -16,6 +16,10 @@ Public Class DdeClient
 
     Public Sub StartAdvise(ByVal item As String, ByVal format As Integer, ByVal hot As Boolean, ByVal timeout As Integer)
         CheckConnected()
+    End Sub
+
+    Public Sub Dispose()
+        connected = False
     End Sub
 
     Public Sub Poke(ByVal item As String, ByVal data As String, ByVal timeout As Integer)
