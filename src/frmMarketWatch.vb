@@ -16,7 +16,7 @@ Public Class frmMarketWatch
    
     Dim lines() As String
     Dim a(15), b(15), d(15), str As String, rs(150) As String, status(150, 150) As Integer
-    Dim l, p, i, j, k, n As Integer
+    Dim l, i, j, k, n As Integer
     Dim cols, rows, ltpcol As Integer
     Dim exl As Boolean
     Dim ipchange As Boolean
@@ -125,22 +125,18 @@ Public Class frmMarketWatch
     End Sub
     Public Function FindTime(ByVal line0 As String) As String
 
-        Dim time(5), line1(5) As String
-        Dim datetime11 As String
         Dim date1 As Date
         Dim date2 As Date
         Dim tz As TimeZone
         tz = TimeZone.CurrentTimeZone
-        date1 = System.DateTime.Now
         date1 = System.DateTime.UtcNow.AddHours(tz.GetUtcOffset(line0).Hours)
         date1 = System.DateTime.UtcNow.AddMinutes(tz.GetUtcOffset(line0).Minutes)
         date1 = System.DateTime.UtcNow.AddSeconds(tz.GetUtcOffset(line0).Seconds)
         date2 = date1.AddHours(5)
         date2 = date2.AddMinutes(30)
         date2 = date2.AddSeconds(0)
-        datetime11 = date2.ToString("H:mm:ss")
 
-        Return datetime11
+        Return date2.ToString("H:mm:ss")
     End Function
     Private Sub ReadData()
         Try
@@ -473,9 +469,7 @@ Public Class frmMarketWatch
 
             Dim xDb As New System.Data.DataTable
 
-            Dim result As Single
-            result = CSng(xDb.Compute(formulastr, Nothing))
-            Return result
+            Return CSng(xDb.Compute(formulastr, Nothing))
         End If
 
     End Function
