@@ -56,11 +56,11 @@ Public Class frmMarketWatch
             mnuexcel.Enabled = False
             Dim info As New IO.FileInfo(AppPath & "\RowSettings.txt")
             If info.Exists Then
-                Dim str As New System.IO.StreamReader(AppPath & "\RowSettings.txt")
+                Dim sr As New System.IO.StreamReader(AppPath & "\RowSettings.txt")
 
-                MainModule.RowStr = str.ReadToEnd
+                MainModule.RowStr = sr.ReadToEnd
                 MainModule.RWS = Split(RowStr, vbNewLine)
-                str.Close()
+                sr.Close()
 
             End If
             ReadCostingRate()
